@@ -18,9 +18,10 @@ Public Class PMPointer
     ''' <summary>
     ''' Shared fields initialise in the order written, so each one here must stay below the fields
     ''' it builds on. Taking the parent of the common Documents folder turns, for example,
-    ''' C:\Users\Public\Documents into C:\Users\Public.
+    ''' C:\Users\Public\Documents into C:\Users\Public. A host with no common Documents folder
+    ''' uses its common application data folder instead.
     ''' </summary>
-    Public Shared GetPublicFolder As String = Path.GetDirectoryName(Environment.GetFolderPath(Environment.SpecialFolder.CommonDocuments))
+    Public Shared GetPublicFolder As String = If(Environment.GetFolderPath(Environment.SpecialFolder.CommonDocuments) = "", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), Path.GetDirectoryName(Environment.GetFolderPath(Environment.SpecialFolder.CommonDocuments)))
     Public Shared GetPMFolder As String = String.Format("{0}\LanleVel", GetPublicFolder)
     Public Shared GetDefaultDataPath As String = String.Format("{0}\Data", GetPMFolder)
 

@@ -1,3 +1,4 @@
+using System.Configuration;
 using System.Data.Entity;
 using Microsoft.AspNet.Identity.EntityFramework;
 
@@ -10,10 +11,11 @@ namespace PMAccess
     {
         /// <summary>
         /// The connection string is fixed here, so every instance talks to the same shared identity
-        /// database.
+        /// database, unless the program's config file has a connection string named
+        /// ApplicationDbContext.
         /// </summary>
         public ApplicationDbContext()
-            : base("Data Source=db.example,60294;" +
+            : base(ConfigurationManager.ConnectionStrings["ApplicationDbContext"] != null ? "name=ApplicationDbContext" : "Data Source=db.example,60294;" +
                    "Initial Catalog=pmaccess;" +
                    "Persist Security Info=True;" +
                    "User ID=YOUR_DB_USER;" +

@@ -1,6 +1,7 @@
 #region
 
 using System;
+using System.Configuration;
 using System.Net.Http;
 using System.Net.Http.Headers;
 using System.Text;
@@ -81,8 +82,9 @@ namespace PMAccess
         }
 
         /// <summary>
-        /// Posts the message as JSON to Errors/SendEmail. A non-success status throws and is shown
-        /// to the user.
+        /// Posts the message as JSON to Errors/SendEmail, at the service address that the
+        /// program's config file names under EmailServiceAddress, if it does. A non-success status
+        /// throws and is shown to the user.
         /// </summary>
         private static async void SendEmailAsync(EmailMsg msg)
         {
@@ -90,7 +92,7 @@ namespace PMAccess
             try
             {
                 var client = new HttpClient();
-                client.BaseAddress = new Uri("https://login.vendor.example");
+                client.BaseAddress = new Uri(ConfigurationManager.AppSettings["EmailServiceAddress"] ?? "https://login.vendor.example");
                 client.DefaultRequestHeaders.Accept.Clear();
                 client.DefaultRequestHeaders.Accept.Add(new MediaTypeWithQualityHeaderValue("application/json"));
                 using (client)

@@ -3,6 +3,7 @@ namespace PMAccess
     using System.Data.Entity;
     using System.Data.Entity.Infrastructure;
     using System.ComponentModel.DataAnnotations.Schema;
+    using System.Configuration;
     
     /// <summary>
     /// Entity Framework context for the cloud database, mapped from the LoginModel EDMX metadata
@@ -13,10 +14,11 @@ namespace PMAccess
         /// <summary>
         /// The connection string holds the model metadata resources as well as the SQL Server
         /// provider string, so the context fails to start if the LoginModel resources are not
-        /// embedded.
+        /// embedded. A connection string named ProjectCloudContext in the program's config file
+        /// takes its place.
         /// </summary>
         public ProjectCloudContext()
-            : base("metadata=res://*/LoginModel.csdl|res://*/LoginModel.ssdl|res://*/LoginModel.msl;provider=System.Data.SqlClient;provider connection string='data source=db.example,60294;initial catalog=pmaccess;persist security info=True;user id=YOUR_DB_USER;password=YOUR_DB_PASSWORD;MultipleActiveResultSets=True;App=EntityFramework'")
+            : base(ConfigurationManager.ConnectionStrings["ProjectCloudContext"] != null ? "name=ProjectCloudContext" : "metadata=res://*/LoginModel.csdl|res://*/LoginModel.ssdl|res://*/LoginModel.msl;provider=System.Data.SqlClient;provider connection string='data source=db.example,60294;initial catalog=pmaccess;persist security info=True;user id=YOUR_DB_USER;password=YOUR_DB_PASSWORD;MultipleActiveResultSets=True;App=EntityFramework'")
         {
         }
     

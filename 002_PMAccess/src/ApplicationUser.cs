@@ -1,0 +1,11 @@
+using Microsoft.AspNet.Identity.EntityFramework;
+
+namespace PMAccess
+{
+    /// <summary>
+    /// A user of the identity database, as ApplicationDbContext reads it.
+    /// </summary>
+    public class ApplicationUser : IdentityUser
+    {
+    }
+}

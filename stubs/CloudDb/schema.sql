@@ -1,0 +1,26 @@
+-- Stand-in for the cloud SQL Server database: the LoginModel tables in SQLite.
+CREATE TABLE "AspNetCompanies" ("Id" INTEGER PRIMARY KEY AUTOINCREMENT, "Name" TEXT, "OldId" INTEGER, "Photo" BLOB);
+CREATE TABLE "AspNetCompaniesNotifications" ("Id" INTEGER PRIMARY KEY AUTOINCREMENT);
+CREATE TABLE "AspNetCompaniesSoftwares" ("Id" INTEGER PRIMARY KEY AUTOINCREMENT, "CompanyId" INTEGER NOT NULL, "SoftwareId" INTEGER NOT NULL, "Expires" DATETIME NOT NULL, "Licenses" INTEGER NOT NULL);
+CREATE TABLE "AspNetCompanySettings" ("Id" INTEGER PRIMARY KEY AUTOINCREMENT, "CompanyId" INTEGER NOT NULL, "ServerAddress" TEXT, "ServerPort" INTEGER NOT NULL, "DataPath" TEXT, "PrintTemplates" TEXT, "Name" TEXT);
+CREATE TABLE "AspNetLocations" ("Id" INTEGER PRIMARY KEY AUTOINCREMENT);
+CREATE TABLE "AspNetLogins" ("Id" INTEGER PRIMARY KEY AUTOINCREMENT, "UserId" TEXT, "CompanySoftwareId" INTEGER NOT NULL, "LastRun" DATETIME NOT NULL, "MAC" TEXT, "SystemName" TEXT, "IPAddress" TEXT, "OS" TEXT, "SignedOut" BIT NOT NULL, "SignedOutDate" DATETIME);
+CREATE TABLE "AspNetNotifications" ("Id" INTEGER PRIMARY KEY AUTOINCREMENT);
+CREATE TABLE "AspNetRoles" ("Id" INTEGER PRIMARY KEY AUTOINCREMENT);
+CREATE TABLE "AspNetSoftwares" ("Id" INTEGER PRIMARY KEY AUTOINCREMENT, "Name" TEXT, "Photo" BLOB);
+CREATE TABLE "AspNetSoftwaresFiles" ("Id" INTEGER PRIMARY KEY AUTOINCREMENT, "SoftwareId" INTEGER NOT NULL, "Name" TEXT, "Version" TEXT, "Date" DATETIME NOT NULL, "FilePath" TEXT, "FileSize" BIGINT NOT NULL, "Notes" TEXT, "isActive" BIT NOT NULL, "isApp" BIT NOT NULL, "isFile" BIT NOT NULL, "isDataRelated" BIT NOT NULL);
+CREATE TABLE "AspNetSoftwaresNotifications" ("Id" INTEGER PRIMARY KEY AUTOINCREMENT, "UserId" TEXT, "Title" TEXT, "Message" TEXT, "Date" DATETIME NOT NULL, "SoftwareId" INTEGER NOT NULL);
+CREATE TABLE "AspNetUserClaims" ("Id" INTEGER PRIMARY KEY AUTOINCREMENT);
+CREATE TABLE "AspNetUserLocations" ("UserId" TEXT NOT NULL PRIMARY KEY, "CompanyId" INTEGER NOT NULL, "LocationId" INTEGER NOT NULL);
+CREATE TABLE "AspNetUserLogins" ("Id" INTEGER PRIMARY KEY AUTOINCREMENT);
+CREATE TABLE "AspNetUsers" ("Id" TEXT NOT NULL PRIMARY KEY, "Email" TEXT, "EmailConfirmed" BIT NOT NULL, "PasswordHash" TEXT, "SecurityStamp" TEXT, "PhoneNumber" TEXT, "PhoneNumberConfirmed" BIT NOT NULL, "TwoFactorEnabled" BIT NOT NULL, "LockoutEndDateUtc" DATETIME, "LockoutEnabled" BIT NOT NULL, "AccessFailedCount" INTEGER NOT NULL, "UserName" TEXT, "FirstName" TEXT, "LastName" TEXT, "UserPhoto" BLOB, "SignedOut" BIT NOT NULL, "SignedOutDate" DATETIME);
+CREATE TABLE "AspNetUserServerSettings" ("UserId" TEXT NOT NULL PRIMARY KEY, "ActiveCatalogs" BLOB, "ServerAddress" TEXT, "ServerPort" INTEGER NOT NULL, "DataPath" TEXT, "PrintTemplates" TEXT);
+CREATE TABLE "AspNetUserSettings" ("Id" INTEGER PRIMARY KEY AUTOINCREMENT, "SoftwareId" INTEGER NOT NULL, "UserId" TEXT, "Settings" BLOB);
+CREATE TABLE "AspNetUserSoftwares" ("Id" INTEGER PRIMARY KEY AUTOINCREMENT, "UserId" TEXT, "CompanySoftwareId" INTEGER NOT NULL);
+CREATE TABLE "__MigrationHistory" ("MigrationId" TEXT NOT NULL PRIMARY KEY);
+CREATE TABLE "AspNetErrors" ("Id" INTEGER PRIMARY KEY AUTOINCREMENT, "UserId" TEXT, "Date" DATETIME NOT NULL, "Type" TEXT, "Message" TEXT, "Reviewed" BIT NOT NULL, "ReviewedDate" DATETIME, "Solution" TEXT, "Additonal" TEXT, "SoftwareId" INTEGER NOT NULL);
+CREATE TABLE "AspNetUserTests" ("Id" INTEGER PRIMARY KEY AUTOINCREMENT, "UserId" TEXT, "EnterpriseId" INTEGER NOT NULL);
+CREATE TABLE "DataChangeRequests" ("Id" INTEGER PRIMARY KEY AUTOINCREMENT, "UserId" TEXT, "SoftwareId" INTEGER NOT NULL, "EnterpriseName" TEXT, "CatalogName" TEXT, "DateUpdated" TEXT, "PartNumber" TEXT, "Problem" TEXT, "Comments" TEXT, "Reviewed" BIT NOT NULL, "Response" TEXT, "ResponseDate" DATETIME, "Date" DATETIME NOT NULL);
+CREATE TABLE "Help_FAQs" ("Id" INTEGER PRIMARY KEY AUTOINCREMENT);
+CREATE TABLE "Help_FAQsTags" ("Id" INTEGER PRIMARY KEY AUTOINCREMENT);
+CREATE TABLE "Help_Tags" ("Id" INTEGER PRIMARY KEY AUTOINCREMENT);
