@@ -89,14 +89,25 @@ namespace PMAccess.Tests
         public static readonly string Outbox = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "outbox");
         private static readonly Lazy<bool> started = new Lazy<bool>(() =>
         {
-            new Thread(() => EmailService.Program.Main(new[] { ConfigurationManager.AppSettings["EmailServiceAddress"], Outbox })) { IsBackground = true }.Start();
-            return true;
+            var address = new Uri(ConfigurationManager.AppSettings["EmailServiceAddress"]);
+            new Thread(() => EmailService.Program.Main(new[] { address.ToString(), Outbox })) { IsBackground = true }.Start();
+            for (int i = 0; i < 50; i++)
+            {
+                try
+                {
+                    using (new System.Net.Sockets.TcpClient(address.Host, address.Port)) return true;
+                }
+                catch (System.Net.Sockets.SocketException)
+                {
+                    Thread.Sleep(100);
+                }
+            }
+            return false;
         });
 
         public static void Start()
         {
-            _ = started.Value;
-            Thread.Sleep(200);
+            Assert.True(started.Value, "The e-mail service stand-in did not start.");
             if (Directory.Exists(Outbox))
                 foreach (string mail in Directory.GetFiles(Outbox)) File.Delete(mail);
         }
