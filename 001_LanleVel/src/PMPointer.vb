@@ -103,7 +103,7 @@ Public Class PMPointer
 
     End Function
     Public Shared Function GetMyPort() As String
-        Return ReadINI(Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles) & "\MySQL\MySQL Server 5.6\my.ini", "client", "port", "53697")
+        Return ReadINI(Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles) & "\MySQL\MySQL Server 5.6\my.ini", "mysqld", "port", "53697")
     End Function
 
     Public Shared Function GetMyPortInstaller() As String

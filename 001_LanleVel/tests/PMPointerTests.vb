@@ -59,14 +59,14 @@ Public Class PMPointerTests
         ' The forward slashes that the ini file keeps are turned back, the default's too.
         Assert.Equal(PMPointer.GetDefaultCatalogDataPath.Replace("/", "\"), PMPointer.GetCatalogDataPath())
 
-        File.WriteAllText(ini, "[client]" & vbLf & "port=3307" & vbLf)
+        File.WriteAllText(ini, "[client]" & vbLf & "port=3306" & vbLf & "[mysqld]" & vbLf & "port=3307" & vbLf)
         Assert.Equal("3307", PMPointer.GetMyPort())
-        ' The server's own port is written; the client port that GetMyPort reads stays.
+        ' The server's own port is written and read back; the client port stays.
         PMPointer.SaveMyPort("3308")
-        Assert.Equal("3307", PMPointer.GetMyPort())
+        Assert.Equal("3308", PMPointer.GetMyPort())
         PMPointer.SaveCatalogDataPath("D:\MySQL\Data")
         Assert.Equal("D:\MySQL\Data", PMPointer.GetCatalogDataPath())
-        Assert.Equal("[client]|port=3307|[mysqld]|port=3308|datadir=D:/MySQL/Data", String.Join("|", File.ReadAllLines(ini)))
+        Assert.Equal("[client]|port=3306|[mysqld]|port=3308|datadir=D:/MySQL/Data", String.Join("|", File.ReadAllLines(ini)))
     End Sub
 
     <Fact>
