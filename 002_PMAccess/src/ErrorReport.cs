@@ -70,7 +70,8 @@ namespace PMAccess
                         user.FirstName, user.LastName);
                     var emailTemplate = new EmailMsg
                     {
-                        Password = "EMAIL_SERVICE_PASSWORD",
+                        // The service's password comes from the program's config file, not the code.
+                        Password = ConfigurationManager.AppSettings["EmailServicePassword"],
                         Message = message
                     };
 

@@ -46,7 +46,10 @@ namespace PMAccess.Tests
                     new object[] { error.UserId, error.Type, error.Message, error.Additonal, error.SoftwareId });
                 Assert.True(DateTime.Now - error.Date < TimeSpan.FromMinutes(1));
             }
-            string mail = EmailStub.WaitForMail();
+            string mail, failure = null;
+            using (User.Answer(User.ReadMessage(text => failure = text)))
+                mail = EmailStub.WaitForMail();
+            Assert.Null(failure);
             Assert.NotNull(mail);
             foreach (string line in new[] { "Username: bob", "Company: Acme", "Name: Bob Stone", "Type: NullReferenceException", "Software: Designer", "Error: Object reference not set", "Additional: I pressed Save" })
                 Assert.Contains(line, mail);

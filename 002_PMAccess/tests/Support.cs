@@ -90,7 +90,7 @@ namespace PMAccess.Tests
         private static readonly Lazy<bool> started = new Lazy<bool>(() =>
         {
             var address = new Uri(ConfigurationManager.AppSettings["EmailServiceAddress"]);
-            new Thread(() => EmailService.Program.Main(new[] { address.ToString(), Outbox })) { IsBackground = true }.Start();
+            new Thread(() => EmailService.Program.Main(new[] { address.ToString(), Outbox, ConfigurationManager.AppSettings["EmailServicePassword"] })) { IsBackground = true }.Start();
             for (int i = 0; i < 50; i++)
             {
                 try

@@ -1,7 +1,7 @@
 // Stand-in for the e-mail service that ErrorReport posts to: it takes POST Errors/SendEmail with
 // the JSON {Password, Message}, delivers the mail by writing it to an outbox folder and printing
-// it, and answers 200; any other body gets 400.
-// Usage: EmailService <loopback prefix, e.g. http://127.0.0.1:5080/> [outbox folder]
+// it, and answers 200; any other body gets 400, and a Password other than the one given gets 401.
+// Usage: EmailService <loopback prefix, e.g. http://127.0.0.1:5080/> [outbox folder] [password]
 using System;
 using System.IO;
 using System.Net;
@@ -14,6 +14,7 @@ namespace EmailService
         public static void Main(string[] args)
         {
             string outbox = args.Length > 1 ? args[1] : "outbox";
+            string password = args.Length > 2 ? args[2] : null;
             Directory.CreateDirectory(outbox);
             var listener = new HttpListener();
             listener.Prefixes.Add(args[0]);
@@ -22,12 +23,12 @@ namespace EmailService
             while (true)
             {
                 HttpListenerContext context = listener.GetContext();
-                context.Response.StatusCode = Deliver(context.Request, outbox);
+                context.Response.StatusCode = Deliver(context.Request, outbox, password);
                 context.Response.Close();
             }
         }
 
-        private static int Deliver(HttpListenerRequest request, string outbox)
+        private static int Deliver(HttpListenerRequest request, string outbox, string password)
         {
             if (request.HttpMethod != "POST" || !request.Url.AbsolutePath.EndsWith("/Errors/SendEmail"))
                 return 404;
@@ -38,6 +39,8 @@ namespace EmailService
                 JObject json = JObject.Parse(body);
                 if (json["Password"] == null || json["Message"] == null)
                     return 400;
+                if (password != null && (string)json["Password"] != password)
+                    return 401;
                 message = (string)json["Message"];
             }
             catch (Exception)
