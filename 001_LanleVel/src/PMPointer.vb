@@ -47,32 +47,25 @@ Public Class PMPointer
     End Function
     Public Shared Function GetFilesPath(ByVal EnterpriseID As String) As String
         ' Reads the pointer file on every call, so a saved change applies to the next path built.
-        Dim directory As String = String.Format("{0}\{1}\Files", GetDataPath, EnterpriseID)
-        Return directory
+        Return String.Format("{0}\{1}\Files", GetDataPath, EnterpriseID)
     End Function
     Public Shared Function GetMaterialsPath(ByVal EnterpriseID As String) As String
-        Dim directory As String = String.Format("{0}\{1}\Materials", GetDataPath, EnterpriseID)
-        Return directory
+        Return String.Format("{0}\{1}\Materials", GetDataPath, EnterpriseID)
     End Function
     Public Shared Function GetSwatchesPath(ByVal EnterpriseID As String) As String
-        Dim directory As String = String.Format("{0}\{1}\Swatches", GetDataPath, EnterpriseID)
-        Return directory
+        Return String.Format("{0}\{1}\Swatches", GetDataPath, EnterpriseID)
     End Function
     Public Shared Function GetImagesPath(ByVal EnterpriseID As String) As String
-        Dim directory As String = String.Format("{0}\{1}\Images", GetDataPath, EnterpriseID)
-        Return directory
+        Return String.Format("{0}\{1}\Images", GetDataPath, EnterpriseID)
     End Function
     Public Shared Function GetSymbolsPath(ByVal EnterpriseID As String) As String
-        Dim directory As String = String.Format("{0}\{1}\Symbols", GetDataPath, EnterpriseID)
-        Return directory
+        Return String.Format("{0}\{1}\Symbols", GetDataPath, EnterpriseID)
     End Function
     Public Shared Function Get2DSymbolsPath(ByVal EnterpriseID As String) As String
-        Dim directory As String = String.Format("{0}\{1}\Symbols\2D", GetDataPath, EnterpriseID)
-        Return directory
+        Return String.Format("{0}\{1}\Symbols\2D", GetDataPath, EnterpriseID)
     End Function
     Public Shared Function Get3DSymbolsPath(ByVal EnterpriseID As String) As String
-        Dim directory As String = String.Format("{0}\{1}\Symbols\3D", GetDataPath, EnterpriseID)
-        Return directory
+        Return String.Format("{0}\{1}\Symbols\3D", GetDataPath, EnterpriseID)
     End Function
 
     Public Shared Function GetServerAddress() As String
@@ -103,11 +96,11 @@ Public Class PMPointer
 
     End Function
     Public Shared Function GetMyPort() As String
-        Return ReadINI(Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles) & "\MySQL\MySQL Server 5.6\my.ini", "mysqld", "port", "53697")
+        Return ReadINI(Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles) & "\MySQL\MySQL Server 5.6\my.ini", "mysqld", "port", GetDefaultDBPort)
     End Function
 
     Public Shared Function GetMyPortInstaller() As String
-        Return ReadINI(IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.Location) & "\my.ini", "mysqld", "port", "53697")
+        Return ReadINI(IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.Location) & "\my.ini", "mysqld", "port", GetDefaultDBPort)
     End Function
 
     Public Shared Function GetCatalogDataPath() As String
@@ -175,7 +168,7 @@ Public Class PMPointer
         UpdatePointer(FolderPath, "Data")
     End Sub
 
-    Private Shared Sub UpdatePointer(ByVal FolderPath As String, ByVal Node As String)
+    Private Shared Sub UpdatePointer(ByVal Value As String, ByVal Node As String)
         If Not (File.Exists(GetPointerPath)) Then CreatePointerXML()
 
         Dim xmlDoc As New XmlDocument
@@ -187,12 +180,12 @@ Public Class PMPointer
 
         If (selectedNode Is Nothing) Then
             Dim newNode As XmlElement = xmlDoc.CreateElement(Node)
-            Dim newText As XmlText = xmlDoc.CreateTextNode(FolderPath)
+            Dim newText As XmlText = xmlDoc.CreateTextNode(Value)
             xmlDoc.DocumentElement.AppendChild(newNode)
             ' LastChild is the element appended on the line above.
             xmlDoc.DocumentElement.LastChild.AppendChild(newText)
         Else
-            selectedNode.InnerText = FolderPath
+            selectedNode.InnerText = Value
         End If
 
         ' The whole file is loaded and rewritten on each call, so saving three values means three
@@ -218,7 +211,7 @@ Public Class PMPointer
             ' Same value as GetDefaultDataPath.
             writer.WriteElementString("Data", String.Format("{0}\Data", GetPMFolder))
             writer.WriteElementString("ServerAddress", "")
-            writer.WriteElementString("ServerPort", (GetDefaultDBPort))
+            writer.WriteElementString("ServerPort", GetDefaultDBPort)
             writer.WriteEndElement()
             writer.WriteEndDocument()
         End Using

@@ -29,7 +29,7 @@ Public Class frmProjectSpec
     Private Sub Button4_Click(sender As Object, e As EventArgs) Handles Button4.Click
         TextBox1.Text = PMPointer.GetDefaultDataPath
         TextBox3.Text = ""
-        TextBox4.Text = "53697"
+        TextBox4.Text = PMPointer.GetDefaultDBPort
     End Sub
 
     Private Sub TextBox4_KeyPress(sender As Object, e As KeyPressEventArgs) Handles TextBox4.KeyPress
