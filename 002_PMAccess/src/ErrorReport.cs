@@ -1,5 +1,3 @@
-#region
-
 using System;
 using System.Configuration;
 using System.Net.Http;
@@ -7,9 +5,6 @@ using System.Net.Http.Headers;
 using System.Text;
 using System.Windows.Forms;
 using Newtonsoft.Json;
-using PMAccess;
-
-#endregion
 
 namespace PMAccess
 {
@@ -46,7 +41,7 @@ namespace PMAccess
                 MessageBox.Show("You have an offline license. Cannot send error.");
             else
             {
-                using (var matrixEntities = new ProjectCloudContext())
+                using (var db = new ProjectCloudContext())
                 {
                     var error = new AspNetErrors();
                     error.UserId = user.Id;
@@ -56,10 +51,10 @@ namespace PMAccess
                     error.Additonal = error_additional;
                     error.SoftwareId = softwareid;
 
-                    matrixEntities.AspNetErrors.Add(error);
+                    db.AspNetErrors.Add(error);
                     // The row is saved before the email goes out, so a mail failure does not lose
                     // the stored report.
-                    matrixEntities.SaveChanges();
+                    db.SaveChanges();
 
 
                     // Placeholders follow argument order, not their place in the text. For
@@ -102,7 +97,7 @@ namespace PMAccess
                     var httpContent = new StringContent(json, Encoding.UTF8, "application/json");
                     response = await client.PostAsync("Errors/SendEmail", httpContent);
 
-                    response.EnsureSuccessStatusCode(); // Throw in not success
+                    response.EnsureSuccessStatusCode(); // Throws if not a success
                 }
             }
             catch (Exception ex)

@@ -2,7 +2,6 @@ namespace PMAccess
 {
     using System.Data.Entity;
     using System.Data.Entity.Infrastructure;
-    using System.ComponentModel.DataAnnotations.Schema;
     using System.Configuration;
     
     /// <summary>

@@ -47,7 +47,7 @@ namespace PMAccess
                 return appTable;
             }
 
-            var apps = new System.Collections.Generic.List<AspNetSoftwares>();
+            System.Collections.Generic.List<AspNetSoftwares> apps;
             using (ProjectCloudContext db = new ProjectCloudContext())
             {
                 // Results are materialised before the context is disposed, so rows are filled
@@ -99,43 +99,43 @@ namespace PMAccess
 
                     // Only the first file row flagged isApp is updated; any other rows for the
                     // product are left unchanged.
-                    AspNetSoftwaresFiles a = software.AspNetSoftwaresFiles.Where(s => s.isApp).FirstOrDefault();
-                    if (a == null)
+                    AspNetSoftwaresFiles appFile = software.AspNetSoftwaresFiles.Where(s => s.isApp).FirstOrDefault();
+                    if (appFile == null)
                     {
-                        a = new AspNetSoftwaresFiles();
-                        a.FileSize = fileSize;
-                        a.Version = Version;
-                        a.Date = DateTime.UtcNow;
-                        a.FilePath = RemoteFilePath;
-                        a.Notes = Changelog;
-                        a.isActive = true;
-                        a.isApp = true;
-                        a.isFile = true;
-                        a.Name = software.Name;
-                        a.SoftwareId = software.Id;
-                        a.isDataRelated = false;
-                        db.AspNetSoftwaresFiles.Add(a);
+                        appFile = new AspNetSoftwaresFiles();
+                        appFile.FileSize = fileSize;
+                        appFile.Version = Version;
+                        appFile.Date = DateTime.UtcNow;
+                        appFile.FilePath = RemoteFilePath;
+                        appFile.Notes = Changelog;
+                        appFile.isActive = true;
+                        appFile.isApp = true;
+                        appFile.isFile = true;
+                        appFile.Name = software.Name;
+                        appFile.SoftwareId = software.Id;
+                        appFile.isDataRelated = false;
+                        db.AspNetSoftwaresFiles.Add(appFile);
                     }
                     else
                     {
-                        a.FileSize = fileSize;
-                        a.Version = Version;
-                        a.Date = DateTime.UtcNow;
-                        a.FilePath = RemoteFilePath;
-                        a.Notes = Changelog;
+                        appFile.FileSize = fileSize;
+                        appFile.Version = Version;
+                        appFile.Date = DateTime.UtcNow;
+                        appFile.FilePath = RemoteFilePath;
+                        appFile.Notes = Changelog;
                     }
 
                     // This exact text is the marker for having no notes; any other value,
                     // including empty, creates a notification.
                     if (Changelog != "No Changelog available")
                     {
-                        AspNetSoftwaresNotifications n = new AspNetSoftwaresNotifications();
-                        n.UserId = "484ac4dd-474b-4096-b4ab-5140d295f788"; //THIS IS THE ADMIN ID FROM PMPORTAL.
-                        n.Title = a.Name + " Updated";
-                        n.Message = Changelog;
-                        n.Date = DateTime.UtcNow;
-                        n.SoftwareId = a.SoftwareId;
-                        db.AspNetSoftwaresNotifications.Add(n);
+                        AspNetSoftwaresNotifications notification = new AspNetSoftwaresNotifications();
+                        notification.UserId = "484ac4dd-474b-4096-b4ab-5140d295f788"; //THIS IS THE ADMIN ID FROM PMPORTAL.
+                        notification.Title = appFile.Name + " Updated";
+                        notification.Message = Changelog;
+                        notification.Date = DateTime.UtcNow;
+                        notification.SoftwareId = appFile.SoftwareId;
+                        db.AspNetSoftwaresNotifications.Add(notification);
                     }
 
                     // The file row and the notification are saved in one call, so either both are
