@@ -8,7 +8,7 @@ Public Class frmProjectSpec
             TextBox1.Text = fbd.SelectedPath
         End If
     End Sub
-    Private Sub frmPaths_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub frmProjectSpec_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         TextBox1.Text = PMPointer.GetDataPath
         TextBox3.Text = PMPointer.GetServerAddress
         TextBox4.Text = PMPointer.GetServerPort
